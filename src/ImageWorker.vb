@@ -1,0 +1,294 @@
+Imports Word = Microsoft.Office.Interop.Word
+Imports Office = Microsoft.Office.Core
+Imports System.Windows.Forms
+Imports System.Drawing
+
+Public Class ImageWorker
+
+    Private wordApp As Word.Application
+    Private rangeStart As Word.Range
+
+    Public Sub New(ByRef applicationObject As Object)
+        ' Initialize classwide objects.
+        wordApp = CType(applicationObject, Word.Application)
+        ' This call is required by the Windows Form Designer.
+        InitializeComponent()
+
+        ' Captured before the list is built, because listing selects every shape in turn. OK_Click
+        ' selects this range again to put the cursor back.
+        rangeStart = wordApp.Selection.Range
+        PutImagesInChecklist()
+    End Sub
+
+    Private Function GetSelectionType(ByVal sel As Word.Selection) As String
+
+        Select Case sel.Type
+            Case Word.WdSelectionType.wdSelectionBlock
+                Return "block"
+            Case Word.WdSelectionType.wdSelectionColumn
+                Return "column"
+            Case Word.WdSelectionType.wdSelectionFrame
+                Return "frame"
+            Case Word.WdSelectionType.wdSelectionInlineShape
+                Return "inline shape"
+            Case Word.WdSelectionType.wdSelectionIP
+                Return "insertion point"
+            Case Word.WdSelectionType.wdSelectionNormal
+                Return "normal text"
+            Case Word.WdSelectionType.wdNoSelection
+                Return "no selection"
+            Case Word.WdSelectionType.wdSelectionRow
+                Return "row"
+            Case Else
+                Return "(unknown)"
+        End Select
+    End Function
+
+    Private Function GetShapeType(ByVal shape As Word.Shape) As String
+        Return shape.Type.ToString()
+    End Function
+
+    ''' <summary>
+    ''' Standard Windows clipboard format number for an enhanced metafile.
+    ''' </summary>
+    Private Const CF_ENHMETAFILE As Integer = 14
+
+    Private Sub GetShapeBitmap(ByRef shape As Word.Shape, ByRef bmp As Bitmap)
+        Dim bNewValue As Boolean
+        Dim hpict As IntPtr
+        Dim metaFile As Imaging.Metafile
+        Dim image As Image
+
+        ' CopyAsPicture acts on the selection, so the shape must be selected first.
+        shape.Select()
+
+        '--Copy the shape image to the clipboard.
+        wordApp.Selection.CopyAsPicture()
+
+        '--Open the Clipboard and obtain the needed shape.
+        bNewValue = ClipboardAPI.OpenClipboard(Me.Handle)
+
+        '--Get the data from the picture clipboard.
+        If bNewValue = True Then
+            ' When the clipboard cannot be opened or holds no metafile, hpict stays zero and bmp
+            ' is left unset, so the caller adds no image.
+            bNewValue = ClipboardAPI.IsClipboardFormatAvailable(CF_ENHMETAFILE)
+
+            If bNewValue <> False Then
+                hpict = ClipboardAPI.GetClipboardData(CF_ENHMETAFILE)
+
+            End If
+        End If
+
+        '--If data has been obtained from the Clipboard...
+        If IntPtr.Zero.Equals(hpict) = False Then
+            '--Convert the handle to a Metafile object.
+            metaFile = New Imaging.Metafile(hpict, True)
+
+            '--Close the Clipboard to unlock it.
+            ClipboardAPI.CloseClipboard()
+
+            image = metaFile
+            Me.MyImage.Image = metaFile
+            ' Scaled to 20 by 20 here; the image list stores its images at 16 by 16.
+            bmp = New Bitmap(image, 20, 20)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Inline shapes are read through the managed clipboard as a bitmap; when no bitmap is present
+    ''' nothing is added for this shape.
+    ''' </summary>
+    Private Sub AddInlineShapeToImageList(ByVal inlineShape As Word.InlineShape)
+
+        inlineShape.Select()
+        wordApp.Selection.CopyAsPicture()
+
+        Dim dataObj As IDataObject
+        Dim bmp As Bitmap
+
+        dataObj = Clipboard.GetDataObject()
+
+        If dataObj.GetDataPresent(GetType(System.Drawing.Bitmap)) Then
+            bmp = CType(dataObj.GetData(GetType(System.Drawing.Bitmap)), Bitmap)
+            Me.ImageList.Images.Add(bmp)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Floating shapes go through the Win32 clipboard as an enhanced metafile instead.
+    ''' </summary>
+    Private Sub AddInlineShapeToImageList(ByVal shape As Word.Shape)
+
+        Dim bmp As Bitmap
+
+        GetShapeBitmap(shape, bmp)
+
+        If Not bmp Is Nothing Then
+            Me.ImageList.Images.Add(bmp)
+        End If
+    End Sub
+
+    Private Sub PutImagesInChecklist()
+        Dim i As Integer
+        Dim shapeCount As Integer
+        Dim inlineCount As Integer
+
+        Dim doc As Word.Document = wordApp.ActiveDocument
+
+        If ImageCheckedListBox.Columns.Count = 0 Then
+            ImageCheckedListBox.Columns.Add("Image", 200, HorizontalAlignment.Left)
+            ImageCheckedListBox.Columns.Add("Type", 200, HorizontalAlignment.Left)
+        End If
+
+        Dim saveCount As Integer
+        saveCount = ImageCheckedListBox.Items.Count
+
+        Dim item As System.Windows.Forms.ListViewItem
+        For Each item In ImageCheckedListBox.Items
+            item.Remove()
+        Next
+
+        Dim totalCount As Integer = doc.InlineShapes.Count + doc.Shapes.Count
+
+        Dim InlineEnumerator As System.Collections.IEnumerator = doc.InlineShapes.GetEnumerator
+        Dim shapeEnumerator As System.Collections.IEnumerator
+
+        ' Dim with an upper bound gives totalCount + 1 slots. Inline entries fill 0 to inlineCount
+        ' - 1 and floating shapes follow, so with 3 inline and 2 floating shapes the second
+        ' floating shape lands at index 4.
+        Dim tmp(totalCount) As String
+        Dim typeArray(totalCount) As String
+
+        Try
+            inlineCount = 0
+            shapeCount = 0
+
+            While InlineEnumerator.MoveNext
+                inlineCount = inlineCount + 1
+                Dim shape As Word.InlineShape = DirectCast(InlineEnumerator.Current, Word.InlineShape)
+                AddInlineShapeToImageList(shape)
+                ' Caption_Click parses this text. The number after the last '#' is the 1-based
+                ' collection index, and the 'Inline' prefix picks the collection; 'Noninline'
+                ' fails that case-sensitive test.
+                tmp(inlineCount - 1) = "Inline shape, index #" & inlineCount.ToString()
+                typeArray(inlineCount - 1) = shape.Type.ToString()
+            End While
+
+            shapeEnumerator = doc.Shapes.GetEnumerator
+
+            While shapeEnumerator.MoveNext
+                shapeCount = shapeCount + 1
+                Dim shape As Word.Shape = DirectCast(shapeEnumerator.Current, Word.Shape)
+                AddInlineShapeToImageList(shape)
+                tmp(inlineCount + shapeCount - 1) = "Noninline shape, index #" & shapeCount.ToString()
+                typeArray(inlineCount + shapeCount - 1) = shape.Type.ToString()
+            End While
+        Catch ex As Exception
+            ' After an error the remaining slots stay Nothing, yet the loop below still adds
+            ' totalCount rows.
+            MsgBox(ex.Message)
+        End Try
+
+        ImageCheckedListBox.SmallImageList = ImageList
+
+        For i = 0 To totalCount - 1
+            ImageCheckedListBox.Items.Add(tmp(i))
+            ImageCheckedListBox.Items(i).SubItems.Add(typeArray(i))
+            ' Assumes the image list holds one image per row, in the same order.
+            ImageCheckedListBox.Items(i).ImageIndex = i
+        Next
+    End Sub
+
+    Private Sub OK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OK.Click
+        rangeStart.Select()
+        Me.Close()
+    End Sub
+
+    Private Sub Caption_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Caption.Click
+
+        Dim item As System.Windows.Forms.ListViewItem
+        Dim str As String
+        Dim start As Integer
+        Dim selected As Boolean
+        Dim shapeType As String
+        Dim index As Integer
+        Dim buffer As Integer
+
+        selected = False
+        buffer = 0
+
+        For Each item In ImageCheckedListBox.Items
+
+            If item.Checked Then
+                selected = True
+
+                shapeType = item.Text
+                ' For 'Noninline shape, index #3' this yields 3.
+                start = shapeType.LastIndexOf("#")
+                str = shapeType.Substring(start + 1)
+                index = CInt(str)
+
+                If shapeType.StartsWith("Inline") Then
+                    ' buffer starts at 0 for each click and is shared by all checked inline items,
+                    ' so an offset reached for one item shifts every later one.
+                    SelectInlineShape(index, buffer)
+                Else
+                    SelectShape(index)
+                End If
+                ' Word numbers the 'Figure' caption itself; the final 0 keeps the label in the
+                ' caption text.
+                wordApp.Selection.InsertCaption("Figure", "", "", Word.WdCaptionPosition.wdCaptionPositionBelow, 0)
+
+            End If
+        Next
+
+        If (selected = False) Then
+            MsgBox("Check one or more images to add a caption to.")
+        End If
+
+    End Sub
+
+    ''' <summary>
+    ''' Each failed lookup adds buffer to the index and retries until buffer reaches 100. Starting
+    ''' at index 2 with buffer 0, the tries are 2, 3, 5, 8 and so on.
+    ''' </summary>
+    Private Sub SelectInlineShape(ByVal index As Integer, ByRef buffer As Integer)
+        index = index + buffer
+        Try
+            Dim inlineShape As Word.InlineShape = CType(wordApp.ActiveDocument.InlineShapes.Item(index), Word.InlineShape)
+            inlineShape.Select()
+        Catch ex As Exception
+            buffer = buffer + 1
+            Dim bufferLimit As Integer = 100
+
+            If buffer < bufferLimit Then
+                SelectInlineShape(index, buffer)
+            Else
+                MsgBox(ex.Message)
+            End If
+        End Try
+    End Sub
+
+    Private Sub SelectAllButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SelectAllButton.Click
+        Dim item As System.Windows.Forms.ListViewItem
+        For Each item In ImageCheckedListBox.Items
+
+            If item.Checked = False Then
+                item.Checked = True
+            End If
+        Next
+    End Sub
+
+    Private Sub DeselectAllButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles DeselectAllButton.Click
+
+        Dim item As System.Windows.Forms.ListViewItem
+        For Each item In ImageCheckedListBox.Items
+
+            If item.Checked = True Then
+                item.Checked = False
+            End If
+        Next
+    End Sub
+
+End Class

@@ -270,6 +270,10 @@ Public Class ImageWorker
         End Try
     End Sub
 
+    Private Sub SelectShape(ByVal index As Integer)
+        wordApp.ActiveDocument.Shapes.Item(index).Select()
+    End Sub
+
     Private Sub SelectAllButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SelectAllButton.Click
         Dim item As System.Windows.Forms.ListViewItem
         For Each item In ImageCheckedListBox.Items

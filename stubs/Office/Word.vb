@@ -37,8 +37,8 @@ Namespace Microsoft.Office.Interop.Word
         ' Pictures and captions, in document order.
         Friend ReadOnly Items As New List(Of Object)
         Friend ReadOnly Selection As New Selection(Me)
-        Public ReadOnly InlineShapes As New InlineShapes(Me)
-        Public ReadOnly Shapes As New Shapes(Me)
+        Public ReadOnly InlineShapes As New Pictures(Of InlineShape)(Me)
+        Public ReadOnly Shapes As New Pictures(Of Shape)(Me)
 
         ' The pictures in order, each with its captions, captions numbered per label.
         Public ReadOnly Property Text As String
@@ -124,22 +124,6 @@ Namespace Microsoft.Office.Interop.Word
             document.Items.Add(picture)
             Return picture
         End Function
-    End Class
-
-    Public Class InlineShapes
-        Inherits Pictures(Of InlineShape)
-
-        Friend Sub New(ByVal document As Document)
-            MyBase.New(document)
-        End Sub
-    End Class
-
-    Public Class Shapes
-        Inherits Pictures(Of Shape)
-
-        Friend Sub New(ByVal document As Document)
-            MyBase.New(document)
-        End Sub
     End Class
 
     Public Class Selection

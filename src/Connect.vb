@@ -57,7 +57,7 @@ ProgId("MyAddin1.Connect")> Public Class Connect
                 .Caption = "Caption Tool"
                 .Style = MsoButtonStyle.msoButtonCaption
                 .Tag = "Caption Tool"
-                .OnAction = "!<MyCOMAddin.Connect>"
+                .OnAction = "!<MyAddin1.Connect>"
                 .Visible = True
             End With
         End If
@@ -94,6 +94,7 @@ ProgId("MyAddin1.Connect")> Public Class Connect
     Private Sub MyButton_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean) Handles MyButton.Click
         Dim MyForm As New ImageWorker(applicationObject)
         MyForm.ShowDialog()
+        MyForm.Dispose()
 
     End Sub
 

@@ -71,7 +71,7 @@ Public Class ImageWorker
         '--Get the data from the picture clipboard.
         If bNewValue = True Then
             ' When the clipboard cannot be opened or holds no metafile, hpict stays zero and bmp
-            ' is left unset, so the caller adds no image.
+            ' is left unset, so the caller adds an empty image.
             bNewValue = ClipboardAPI.IsClipboardFormatAvailable(CF_ENHMETAFILE)
 
             If bNewValue <> False Then
@@ -82,22 +82,22 @@ Public Class ImageWorker
 
         '--If data has been obtained from the Clipboard...
         If IntPtr.Zero.Equals(hpict) = False Then
-            '--Convert the handle to a Metafile object.
-            metaFile = New Imaging.Metafile(hpict, True)
-
-            '--Close the Clipboard to unlock it.
-            ClipboardAPI.CloseClipboard()
+            '--Convert the handle to a Metafile object; the clipboard keeps the handle.
+            metaFile = New Imaging.Metafile(hpict, False)
 
             image = metaFile
             Me.MyImage.Image = metaFile
             ' Scaled to 20 by 20 here; the image list stores its images at 16 by 16.
             bmp = New Bitmap(image, 20, 20)
         End If
+
+        '--Close the Clipboard to unlock it.
+        ClipboardAPI.CloseClipboard()
     End Sub
 
     ''' <summary>
     ''' Inline shapes are read through the managed clipboard as a bitmap; when no bitmap is present
-    ''' nothing is added for this shape.
+    ''' an empty image is added for this shape, so each row keeps its own image.
     ''' </summary>
     Private Sub AddInlineShapeToImageList(ByVal inlineShape As Word.InlineShape)
 
@@ -112,6 +112,8 @@ Public Class ImageWorker
         If dataObj.GetDataPresent(GetType(System.Drawing.Bitmap)) Then
             bmp = CType(dataObj.GetData(GetType(System.Drawing.Bitmap)), Bitmap)
             Me.ImageList.Images.Add(bmp)
+        Else
+            Me.ImageList.Images.Add(New Bitmap(1, 1))
         End If
     End Sub
 
@@ -126,6 +128,8 @@ Public Class ImageWorker
 
         If Not bmp Is Nothing Then
             Me.ImageList.Images.Add(bmp)
+        Else
+            Me.ImageList.Images.Add(New Bitmap(1, 1))
         End If
     End Sub
 
@@ -185,17 +189,18 @@ Public Class ImageWorker
                 typeArray(inlineCount + shapeCount - 1) = shape.Type.ToString()
             End While
         Catch ex As Exception
-            ' After an error the remaining slots stay Nothing, yet the loop below still adds
-            ' totalCount rows.
+            ' After an error the remaining slots stay Nothing, and the loop below stops at the
+            ' first of them.
             MsgBox(ex.Message)
         End Try
 
         ImageCheckedListBox.SmallImageList = ImageList
 
         For i = 0 To totalCount - 1
+            If tmp(i) Is Nothing Then Exit For
             ImageCheckedListBox.Items.Add(tmp(i))
             ImageCheckedListBox.Items(i).SubItems.Add(typeArray(i))
-            ' Assumes the image list holds one image per row, in the same order.
+            ' The image list holds one image per row, in the same order.
             ImageCheckedListBox.Items(i).ImageIndex = i
         Next
     End Sub

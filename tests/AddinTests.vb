@@ -1,3 +1,4 @@
+Imports System.Drawing
 Imports System.Reflection
 Imports System.Windows.Forms
 Imports Extensibility
@@ -92,13 +93,19 @@ Public Class AddinTests
         Assert.Empty(CaptionTools)
     End Sub
 
+    ' A floating picture that isn't a metafile gets an empty thumbnail, and the clipboard is free for the next one.
     <Fact>
     Public Sub ButtonOpensImageWorkerListingEveryPicture()
+        Dim folder = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "samples")
+        app.ActiveDocument.Shapes.AddPicture(IO.Path.Combine(folder, "green.png"))
+        app.ActiveDocument.Shapes.AddPicture(IO.Path.Combine(folder, "drawing.emf"))
         Load(addIn, ext_ConnectMode.ext_cm_Startup)
         Dim messages = Press(Sub(form, list)
-                  Assert.Equal({"Inline shape, index #1 wdInlineShapePicture", "Inline shape, index #2 wdInlineShapePicture", "Noninline shape, index #1 msoPicture"},
+                  Assert.Equal({"Inline shape, index #1 wdInlineShapePicture", "Inline shape, index #2 wdInlineShapePicture", "Noninline shape, index #1 msoPicture",
+                                "Noninline shape, index #2 msoPicture", "Noninline shape, index #3 msoPicture"},
                                list.Items.Cast(Of ListViewItem)().Select(Function(row) row.Text & " " & row.SubItems(1).Text))
-                  Assert.Equal(3, list.SmallImageList.Images.Count)
+                  Assert.Equal({True, True, True, False, True},
+                               list.Items.Cast(Of ListViewItem)().Select(Function(row) DirectCast(list.SmallImageList.Images(row.ImageIndex), Bitmap).GetPixel(8, 8).A > 0))
               End Sub)
         Assert.Empty(messages)
     End Sub

@@ -1,6 +1,7 @@
 ' Stand-in for Word's type library: one document held in memory, made of picture files and captions.
 Imports System.Drawing
 Imports System.Drawing.Imaging
+Imports System.Runtime.InteropServices
 Imports System.Windows.Forms
 Imports Microsoft.Office.Core
 
@@ -150,13 +151,16 @@ Namespace Microsoft.Office.Interop.Word
         End Property
 
         ' Puts the selected picture on the clipboard: as a Bitmap, and an enhanced metafile's handle under its format.
+        ' Raises an error while another window holds the clipboard open.
         Public Sub CopyAsPicture()
             Dim image = System.Drawing.Image.FromFile(Item.FileName)
+            If Not OpenClipboard(IntPtr.Zero) Then Throw New ExternalException("The clipboard is in use.")
             Dim data As New DataObject
             data.SetData(GetType(Bitmap), New Bitmap(image))
             Clipboard.SetDataObject(data)
             EmptyClipboard()
             If TypeOf image Is Metafile Then SetClipboardData(CF_ENHMETAFILE, DirectCast(image, Metafile).GetHenhmetafile())
+            CloseClipboard()
         End Sub
 
         Public Sub InsertCaption(ByVal Label As String, ByVal Title As String, ByVal TitleAutoText As String, ByVal Position As WdCaptionPosition, ByVal ExcludeLabel As Boolean)
@@ -165,6 +169,8 @@ Namespace Microsoft.Office.Interop.Word
         End Sub
 
         Private Const CF_ENHMETAFILE As Integer = 14
+        Private Declare Function OpenClipboard Lib "user32.dll" (ByVal hWnd As IntPtr) As Boolean
+        Private Declare Function CloseClipboard Lib "user32.dll" () As Boolean
         Private Declare Function EmptyClipboard Lib "user32.dll" () As Boolean
         Private Declare Function SetClipboardData Lib "user32.dll" (ByVal uFormat As Integer, ByVal hMem As IntPtr) As IntPtr
     End Class

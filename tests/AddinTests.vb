@@ -11,9 +11,9 @@ Public Class AddinTests
     Private ReadOnly app As New Word.Application
     Private ReadOnly addIn As IDTExtensibility2 = CreateObject("MyAddin1.Connect")
     Private custom As Array = New Object() {}
+    Private ReadOnly folder As String = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "samples")
 
     Public Sub New()
-        Dim folder = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "samples")
         app.ActiveDocument.InlineShapes.AddPicture(IO.Path.Combine(folder, "blue.png"))
         app.ActiveDocument.Shapes.AddPicture(IO.Path.Combine(folder, "drawing.emf"))
         app.ActiveDocument.InlineShapes.AddPicture(IO.Path.Combine(folder, "green.png"))
@@ -96,7 +96,6 @@ Public Class AddinTests
     ' A floating picture that isn't a metafile gets an empty thumbnail, and the clipboard is free for the next one.
     <Fact>
     Public Sub ButtonOpensImageWorkerListingEveryPicture()
-        Dim folder = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "samples")
         app.ActiveDocument.Shapes.AddPicture(IO.Path.Combine(folder, "green.png"))
         app.ActiveDocument.Shapes.AddPicture(IO.Path.Combine(folder, "drawing.emf"))
         Load(addIn, ext_ConnectMode.ext_cm_Startup)

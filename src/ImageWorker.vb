@@ -120,7 +120,7 @@ Public Class ImageWorker
     ''' <summary>
     ''' Floating shapes go through the Win32 clipboard as an enhanced metafile instead.
     ''' </summary>
-    Private Sub AddInlineShapeToImageList(ByVal shape As Word.Shape)
+    Private Sub AddShapeToImageList(ByVal shape As Word.Shape)
 
         Dim bmp As Bitmap
 
@@ -184,7 +184,7 @@ Public Class ImageWorker
             While shapeEnumerator.MoveNext
                 shapeCount = shapeCount + 1
                 Dim shape As Word.Shape = DirectCast(shapeEnumerator.Current, Word.Shape)
-                AddInlineShapeToImageList(shape)
+                AddShapeToImageList(shape)
                 tmp(inlineCount + shapeCount - 1) = "Noninline shape, index #" & shapeCount.ToString()
                 typeArray(inlineCount + shapeCount - 1) = shape.Type.ToString()
             End While

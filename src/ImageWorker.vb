@@ -218,10 +218,10 @@ Public Class ImageWorker
         Dim selected As Boolean
         Dim shapeType As String
         Dim index As Integer
-        Dim buffer As Integer
+        Dim offset As Integer
 
         selected = False
-        buffer = 0
+        offset = 0
 
         For Each item In ImageCheckedListBox.Items
 
@@ -235,9 +235,9 @@ Public Class ImageWorker
                 index = CInt(str)
 
                 If shapeType.StartsWith("Inline") Then
-                    ' buffer starts at 0 for each click and is shared by all checked inline items,
+                    ' offset starts at 0 for each click and is shared by all checked inline items,
                     ' so an offset reached for one item shifts every later one.
-                    SelectInlineShape(index, buffer)
+                    SelectInlineShape(index, offset)
                 Else
                     SelectShape(index)
                 End If
@@ -255,20 +255,20 @@ Public Class ImageWorker
     End Sub
 
     ''' <summary>
-    ''' Each failed lookup adds buffer to the index and retries until buffer reaches 100. Starting
-    ''' at index 2 with buffer 0, the tries are 2, 3, 5, 8 and so on.
+    ''' Each failed lookup adds offset to the index and retries until offset reaches 100. Starting
+    ''' at index 2 with offset 0, the tries are 2, 3, 5, 8 and so on.
     ''' </summary>
-    Private Sub SelectInlineShape(ByVal index As Integer, ByRef buffer As Integer)
-        index = index + buffer
+    Private Sub SelectInlineShape(ByVal index As Integer, ByRef offset As Integer)
+        index = index + offset
         Try
             Dim inlineShape As Word.InlineShape = CType(wordApp.ActiveDocument.InlineShapes.Item(index), Word.InlineShape)
             inlineShape.Select()
         Catch ex As Exception
-            buffer = buffer + 1
-            Dim bufferLimit As Integer = 100
+            offset = offset + 1
+            Dim offsetLimit As Integer = 100
 
-            If buffer < bufferLimit Then
-                SelectInlineShape(index, buffer)
+            If offset < offsetLimit Then
+                SelectInlineShape(index, offset)
             Else
                 MsgBox(ex.Message)
             End If

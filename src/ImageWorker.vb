@@ -161,7 +161,7 @@ Public Class ImageWorker
         ' Dim with an upper bound gives totalCount + 1 slots. Inline entries fill 0 to inlineCount
         ' - 1 and floating shapes follow, so with 3 inline and 2 floating shapes the second
         ' floating shape lands at index 4.
-        Dim tmp(totalCount) As String
+        Dim textArray(totalCount) As String
         Dim typeArray(totalCount) As String
 
         Try
@@ -175,7 +175,7 @@ Public Class ImageWorker
                 ' Caption_Click parses this text. The number after the last '#' is the 1-based
                 ' collection index, and the 'Inline' prefix picks the collection; 'Noninline'
                 ' fails that case-sensitive test.
-                tmp(inlineCount - 1) = "Inline shape, index #" & inlineCount.ToString()
+                textArray(inlineCount - 1) = "Inline shape, index #" & inlineCount.ToString()
                 typeArray(inlineCount - 1) = shape.Type.ToString()
             End While
 
@@ -185,7 +185,7 @@ Public Class ImageWorker
                 shapeCount = shapeCount + 1
                 Dim shape As Word.Shape = DirectCast(shapeEnumerator.Current, Word.Shape)
                 AddShapeToImageList(shape)
-                tmp(inlineCount + shapeCount - 1) = "Noninline shape, index #" & shapeCount.ToString()
+                textArray(inlineCount + shapeCount - 1) = "Noninline shape, index #" & shapeCount.ToString()
                 typeArray(inlineCount + shapeCount - 1) = shape.Type.ToString()
             End While
         Catch ex As Exception
@@ -197,8 +197,8 @@ Public Class ImageWorker
         ImageCheckedListBox.SmallImageList = ImageList
 
         For i = 0 To totalCount - 1
-            If tmp(i) Is Nothing Then Exit For
-            ImageCheckedListBox.Items.Add(tmp(i))
+            If textArray(i) Is Nothing Then Exit For
+            ImageCheckedListBox.Items.Add(textArray(i))
             ImageCheckedListBox.Items(i).SubItems.Add(typeArray(i))
             ' The image list holds one image per row, in the same order.
             ImageCheckedListBox.Items(i).ImageIndex = i

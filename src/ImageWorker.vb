@@ -54,7 +54,7 @@ Public Class ImageWorker
     Private Const CF_ENHMETAFILE As Integer = 14
 
     Private Sub GetShapeBitmap(ByRef shape As Word.Shape, ByRef bmp As Bitmap)
-        Dim bNewValue As Boolean
+        Dim bResult As Boolean
         Dim hpict As IntPtr
         Dim metaFile As Imaging.Metafile
         Dim image As Image
@@ -66,15 +66,15 @@ Public Class ImageWorker
         wordApp.Selection.CopyAsPicture()
 
         '--Open the Clipboard and obtain the needed shape.
-        bNewValue = ClipboardAPI.OpenClipboard(Me.Handle)
+        bResult = ClipboardAPI.OpenClipboard(Me.Handle)
 
         '--Get the data from the picture clipboard.
-        If bNewValue = True Then
+        If bResult = True Then
             ' When the clipboard cannot be opened or holds no metafile, hpict stays zero and bmp
             ' is left unset, so the caller adds an empty image.
-            bNewValue = ClipboardAPI.IsClipboardFormatAvailable(CF_ENHMETAFILE)
+            bResult = ClipboardAPI.IsClipboardFormatAvailable(CF_ENHMETAFILE)
 
-            If bNewValue <> False Then
+            If bResult <> False Then
                 hpict = ClipboardAPI.GetClipboardData(CF_ENHMETAFILE)
 
             End If

@@ -57,7 +57,6 @@ Public Class ImageWorker
         Dim bResult As Boolean
         Dim hpict As IntPtr
         Dim metaFile As Imaging.Metafile
-        Dim image As Image
 
         ' CopyAsPicture acts on the selection, so the shape must be selected first.
         shape.Select()
@@ -85,10 +84,9 @@ Public Class ImageWorker
             '--Convert the handle to a Metafile object; the clipboard keeps the handle.
             metaFile = New Imaging.Metafile(hpict, False)
 
-            image = metaFile
             Me.MyImage.Image = metaFile
             ' Scaled to 20 by 20 here; the image list stores its images at 16 by 16.
-            bmp = New Bitmap(image, 20, 20)
+            bmp = New Bitmap(metaFile, 20, 20)
         End If
 
         '--Close the Clipboard to unlock it.
@@ -144,9 +142,6 @@ Public Class ImageWorker
             ImageCheckedListBox.Columns.Add("Image", 200, HorizontalAlignment.Left)
             ImageCheckedListBox.Columns.Add("Type", 200, HorizontalAlignment.Left)
         End If
-
-        Dim saveCount As Integer
-        saveCount = ImageCheckedListBox.Items.Count
 
         Dim item As System.Windows.Forms.ListViewItem
         For Each item In ImageCheckedListBox.Items
@@ -261,7 +256,7 @@ Public Class ImageWorker
     Private Sub SelectInlineShape(ByVal index As Integer, ByRef offset As Integer)
         index = index + offset
         Try
-            Dim inlineShape As Word.InlineShape = CType(wordApp.ActiveDocument.InlineShapes.Item(index), Word.InlineShape)
+            Dim inlineShape As Word.InlineShape = wordApp.ActiveDocument.InlineShapes.Item(index)
             inlineShape.Select()
         Catch ex As Exception
             offset = offset + 1

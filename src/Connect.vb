@@ -50,8 +50,7 @@ ProgId("MyAddin1.Connect")> Public Class Connect
 
         ' * If control doesn't exist, create it.
         If MyButton Is Nothing Then
-            ' Control type 1 is a plain button.
-            MyButton = CType(CmdBar.Controls.Add(1, Missing.Value, _
+            MyButton = CType(CmdBar.Controls.Add(MsoControlType.msoControlButton, Missing.Value, _
              Missing.Value, Missing.Value, Missing.Value), Office.CommandBarButton)
             With MyButton
                 .Caption = "Caption Tool"

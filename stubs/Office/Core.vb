@@ -1,6 +1,10 @@
 ' Stand-in for Office's command bars: the toolbars Word holds, and their buttons.
 Namespace Microsoft.Office.Core
 
+    Public Enum MsoControlType
+        msoControlButton = 1
+    End Enum
+
     Public Enum MsoButtonStyle
         msoButtonCaption = 2
     End Enum

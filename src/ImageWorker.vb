@@ -236,9 +236,9 @@ Public Class ImageWorker
                 Else
                     SelectShape(index)
                 End If
-                ' Word numbers the 'Figure' caption itself; the final 0 keeps the label in the
-                ' caption text.
-                wordApp.Selection.InsertCaption("Figure", "", "", Word.WdCaptionPosition.wdCaptionPositionBelow, 0)
+                ' Word numbers the 'Figure' caption itself; ExcludeLabel False keeps the label in
+                ' the caption text.
+                wordApp.Selection.InsertCaption("Figure", "", "", Word.WdCaptionPosition.wdCaptionPositionBelow, False)
 
             End If
         Next
